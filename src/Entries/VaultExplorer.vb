@@ -7,10 +7,7 @@ Public Class VaultExplorer
 
     Private Property _commands As VaultExplorerCommands
 
-    ''' <summary>
-    ''' Shadows rather than Overrides, so this runs only when called through this type.
-    ''' </summary>
-    Public Shadows Sub Load(ByRef loader As Object)
+    Public Overrides Sub Load(ByRef loader As Object)
         MyBase.Load(loader)
         _commands = New VaultExplorerCommands()
     End Sub

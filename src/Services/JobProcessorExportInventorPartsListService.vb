@@ -165,10 +165,6 @@ Namespace Services
 						'Sista raden
 						xlSheet.Cells.Item(currentRow, "AL").Value = Math.Round(oMassProps.Mass, 2)
 
-						' Moving on here places the parent's spare-part flag and the title row
-						' below the assembly weight.
-						currentRow += 1
-
 					End If
 
 				End If
