@@ -49,9 +49,9 @@ Namespace Inventor
         End Function
 
         Public Function Open(fullDocumentName As String, Optional openVisible As Boolean = True) As Document
-            Dim folder = Path.GetDirectoryName(Path.GetFullPath(fullDocumentName))
             Dim doc As Document = JsonConvert.DeserializeObject(File.ReadAllText(fullDocumentName), DocumentClasses(DocumentTypeOf(fullDocumentName)))
             doc.FullDocumentName = Path.GetFullPath(fullDocumentName)
+            Dim folder = Path.GetDirectoryName(doc.FullDocumentName)
             For Each sheet In If(TryCast(doc, DrawingDocument)?.Sheets, New Items(Of Sheet))
                 For Each view In sheet.DrawingViews
                     view.ReferencedDocumentDescriptor.FullDocumentName = Path.GetFullPath(view.ReferencedDocumentDescriptor.FullDocumentName, folder)
