@@ -78,17 +78,17 @@ Namespace Services
 
 				Dim currentRow As Integer = 2
 
-				Dim sortedList = New List(Of Inventor.PartsListRow)
+				Dim reversedRows = New List(Of Inventor.PartsListRow)
 
 				For Each itm In activePartsList.PartsListRows
-					sortedList.Add(itm)
+					reversedRows.Add(itm)
 				Next
 
 				' Reversing the rows writes the last parts-list row into spreadsheet row 2 and the
 				' first one at the bottom.
-				sortedList.Reverse()
+				reversedRows.Reverse()
 
-				For Each partsRowItr As Inventor.PartsListRow In sortedList
+				For Each partsRowItr As Inventor.PartsListRow In reversedRows
 
 					xlApp.ActiveWindow.SmallScroll(Down:=1)
 
@@ -290,9 +290,9 @@ Namespace Services
 
 		End Function
 
-		Public Function GetSpareParts(ByVal fulleFileName As String) As String
+		Public Function GetSpareParts(ByVal fullFileName As String) As String
 
-			Dim file = VaultService.GetVaultFileByWorkFolderName(fulleFileName)
+			Dim file = VaultService.GetVaultFileByWorkFolderName(fullFileName)
 			Dim partSparePart = VaultService.GetPropertyValue(file.ToFileIteration, "Spare Part")
 
 			' An "X" is returned only when the value's text equals TRUE, ignoring case. Otherwise
@@ -305,12 +305,12 @@ Namespace Services
 
 		End Function
 
-		Public Function GetSpecial(ByVal fulleFileName As String) As String
+		Public Function GetSpecial(ByVal fullFileName As String) As String
 
-			Dim file = VaultService.GetVaultFileByWorkFolderName(fulleFileName)
-			Dim property_Special = VaultService.GetPropertyValue(file.ToFileIteration, "Special")
+			Dim file = VaultService.GetVaultFileByWorkFolderName(fullFileName)
+			Dim partSpecial = VaultService.GetPropertyValue(file.ToFileIteration, "Special")
 
-			If property_Special IsNot Nothing AndAlso property_Special.Val IsNot Nothing AndAlso property_Special.Val.ToString.ToUpper = "TRUE" Then
+			If partSpecial IsNot Nothing AndAlso partSpecial.Val IsNot Nothing AndAlso partSpecial.Val.ToString.ToUpper = "TRUE" Then
 				Return "X"
 			End If
 
