@@ -1,5 +1,6 @@
 Imports System.Collections.Generic
 Imports Rad.Common.Vault.Utils
+Imports Rad.Extension.RaldeNix.Constants
 
 Namespace Services
 
@@ -57,7 +58,7 @@ Namespace Services
 				Dim xlWb As Microsoft.Office.Interop.Excel.Workbook = .Workbooks.Add()
 				Dim xlSht As Microsoft.Office.Interop.Excel.Worksheet = xlWb.ActiveSheet
 
-				Dim xlRangeToSelect As Microsoft.Office.Interop.Excel.Range = xlSht.Range("A1")
+				Dim xlRangeToSelect As Microsoft.Office.Interop.Excel.Range = xlSht.Range(ExcelColumns.A1)
 				xlRangeToSelect.Select()
 
 			End With
@@ -93,7 +94,7 @@ Namespace Services
 					xlApp.ActiveWindow.SmallScroll(Down:=1)
 
 					'Rit ut texten i excel.
-					Dim xlRange = xlSheet.Range("A" & currentRow.ToString, GetEndColumn(activePartsList, currentRow))
+					Dim xlRange = xlSheet.Range(ExcelColumns.A & currentRow.ToString, GetEndColumn(activePartsList, currentRow))
 
 					' The range is exactly as wide as the parts list has columns, so cell i takes
 					' parts-list column i.
@@ -117,15 +118,15 @@ Namespace Services
 							' The accuracy is set before Mass is read, so the rounded kilograms
 							' use medium accuracy.
 							oMassProps.Accuracy = Inventor.MassPropertiesAccuracyEnum.kMediumAccuracy
-							xlSheet.Cells.Item(currentRow, "AL").Value = Math.Round(oMassProps.Mass, 2)
+							xlSheet.Cells.Item(currentRow, ExcelColumns.AL).Value = Math.Round(oMassProps.Mass, 2)
 
 						End If
 
 						'Spare Part
-						xlSheet.Cells.Item(currentRow, "AM").Value = GetSpareParts(fileFullName)
+						xlSheet.Cells.Item(currentRow, ExcelColumns.AM).Value = GetSpareParts(fileFullName)
 
 						'Special
-						xlSheet.Cells.Item(currentRow, "AN").Value = GetSpecial(fileFullName)
+						xlSheet.Cells.Item(currentRow, ExcelColumns.AN).Value = GetSpecial(fileFullName)
 
 					End If
 
@@ -134,7 +135,7 @@ Namespace Services
 				Next
 
 				'Rit ut texten i excel åt vänster (kolumnen B,C etc)
-				Dim xlRangeEnd = xlSheet.Range("A" & currentRow.ToString, GetEndColumn(activePartsList, currentRow))
+				Dim xlRangeEnd = xlSheet.Range(ExcelColumns.A & currentRow.ToString, GetEndColumn(activePartsList, currentRow))
 
 				For i As Integer = 1 To xlRangeEnd.Count
 
@@ -163,19 +164,19 @@ Namespace Services
 						oMassProps.Accuracy = Inventor.MassPropertiesAccuracyEnum.kMediumAccuracy
 
 						'Sista raden
-						xlSheet.Cells.Item(currentRow, "AL").Value = Math.Round(oMassProps.Mass, 2)
+						xlSheet.Cells.Item(currentRow, ExcelColumns.AL).Value = Math.Round(oMassProps.Mass, 2)
 
 					End If
 
 				End If
 
 				'Spare Part
-				xlSheet.Cells.Item(currentRow, "AM").Value = GetSpareParts(Me.InventorDocument.FullDocumentName)
+				xlSheet.Cells.Item(currentRow, ExcelColumns.AM).Value = GetSpareParts(Me.InventorDocument.FullDocumentName)
 
 				currentRow += 1
 
 				'Rubriker
-				Dim xlRangeTitles = xlSheet.Range("A" & currentRow.ToString, GetEndColumn(activePartsList, currentRow))
+				Dim xlRangeTitles = xlSheet.Range(ExcelColumns.A & currentRow.ToString, GetEndColumn(activePartsList, currentRow))
 
 				For i As Integer = 1 To xlRangeTitles.Count
 					xlRangeTitles.Item(i).Value = activePartsList.PartsListColumns.Item(i).Title
@@ -183,15 +184,15 @@ Namespace Services
 
 				'Viktrubriker i sista raden
 				currentRow = activePartsList.PartsListRows.Count + 3
-				xlSheet.Cells.Item(currentRow, "AL").Value = "Vikt i kilogram"
-				xlSheet.Cells.Item(currentRow, "AM").Value = "Spare Part"
-				xlSheet.Cells.Item(currentRow, "AN").Value = "Special"
+				xlSheet.Cells.Item(currentRow, ExcelColumns.AL).Value = ExcelHeaders.ViktIKilogram
+				xlSheet.Cells.Item(currentRow, ExcelColumns.AM).Value = ExcelHeaders.SparePart
+				xlSheet.Cells.Item(currentRow, ExcelColumns.AN).Value = ExcelHeaders.Special
 
 				'Formatera texten till vänster
 				xlSheet.UsedRange.Columns.AutoFit()
 				xlSheet.UsedRange.Columns.HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignLeft
 
-				Dim xlRangeToSelect As Microsoft.Office.Interop.Excel.Range = xlSheet.Range("A1")
+				Dim xlRangeToSelect As Microsoft.Office.Interop.Excel.Range = xlSheet.Range(ExcelColumns.A1)
 				xlRangeToSelect.Select()
 
 				xlSheet.SaveAs(TargetFileFullName)
