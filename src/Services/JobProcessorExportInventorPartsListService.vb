@@ -58,8 +58,7 @@ Namespace Services
 				Dim xlWb As Microsoft.Office.Interop.Excel.Workbook = .Workbooks.Add()
 				Dim xlSht As Microsoft.Office.Interop.Excel.Worksheet = xlWb.ActiveSheet
 
-				Dim xlRangeToSelect As Microsoft.Office.Interop.Excel.Range = xlSht.Range(ExcelColumns.A1)
-				xlRangeToSelect.Select()
+				xlSht.Range(ExcelColumns.A1).Select()
 
 			End With
 
@@ -192,8 +191,7 @@ Namespace Services
 				xlSheet.UsedRange.Columns.AutoFit()
 				xlSheet.UsedRange.Columns.HorizontalAlignment = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignLeft
 
-				Dim xlRangeToSelect As Microsoft.Office.Interop.Excel.Range = xlSheet.Range(ExcelColumns.A1)
-				xlRangeToSelect.Select()
+				xlSheet.Range(ExcelColumns.A1).Select()
 
 				xlSheet.SaveAs(TargetFileFullName)
 
